@@ -32,6 +32,7 @@ Public Class MyXML
             Catch ex As Exception
                 vDocu = Nothing
                 Root = Nothing
+                Throw
             End Try
 
         End If

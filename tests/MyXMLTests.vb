@@ -72,6 +72,9 @@ Public Class MyXMLTests
         Assert.Equal(1, conf.Root.SelectNodes("//x:server", conf.Get_NameSpace).Count)
         Assert.Equal("", conf.Read("db", "server"))
         Assert.Null(conf.GetNode("db"))
+
+        IO.File.WriteAllText(file, "<zenvimex xmlns='http://zenvimex.com'><db>")
+        Assert.Throws(Of XmlException)(Function() New MyXML(file))
     End Sub
 
     <Fact>
