@@ -86,14 +86,14 @@ Public Class MyXML
                          Optional ByVal defaltvalue As String = "",
                          Optional ByVal Nullvalue As String = "") As String
 
-        ' Returns an empty string when the file, head or sub node is missing.
-        If Not Exist() Then Return ""
+        ' Returns the default when the file, head or sub node is missing.
+        If Not Exist() Then Return defaltvalue
 
         Dim head As XmlElement = Root.SelectSingleNode(appkey, nsmgr)
-        If head Is Nothing Then Return ""
+        If head Is Nothing Then Return defaltvalue
 
         Dim sub1 As XmlElement = head.SelectSingleNode(subkey, nsmgr)
-        If sub1 Is Nothing Then Return ""
+        If sub1 Is Nothing Then Return defaltvalue
 
         Return sub1.InnerText
     End Function

@@ -46,6 +46,8 @@ Public Class MyXMLTests
         Assert.Equal("", conf.Read("db", "port"))
         Assert.Equal("d", conf("web", "server", "d"))
         Assert.Equal("d", conf("db", "port", "d"))
+        Assert.Equal("d", conf.Read("web", "server", "d"))
+        Assert.Equal("d", conf.Read("db", "port", "d"))
     End Sub
 
     <Fact>
@@ -54,6 +56,7 @@ Public Class MyXMLTests
         Dim conf As New MyXML(file)
         Assert.Equal("", conf.Read("db", "server"))
         Assert.Equal("d", conf("db", "server", "d"))
+        Assert.Equal("d", conf.Read("db", "server", "d"))
         conf("db", "server") = "a"
         Assert.False(IO.File.Exists(file))
         Assert.Null(conf.GetNode("db"))
