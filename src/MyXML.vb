@@ -106,7 +106,7 @@ Public Class MyXML
         Return nsmgr
     End Function
     Public Function CreateElement(name As String) As XmlElement
-        Return Docu.CreateElement(name, NS.DefaultNamespace)
+        Return Docu.CreateElement(name, Root.NamespaceURI)
     End Function
 
 

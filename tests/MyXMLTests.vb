@@ -89,7 +89,7 @@ Public Class MyXMLTests
         log.InnerText = "on"
         conf.Root.AppendChild(log)
         conf.Save()
-        Assert.Equal("on", New MyXML(file).GetNode("log").InnerText)
+        Assert.Equal("on", New MyXML(file).GetNode("x:log").InnerText)
     End Sub
 
     <Fact>
