@@ -117,8 +117,7 @@ Public Class MyXML
     Public Function GetNodes(ByVal appkey As String) As XmlNodeList
         If Docu Is Nothing Then Return Nothing
 
-        Dim nodes As XmlNodeList = Root.SelectNodes(appkey, nsmgr)
-        Return nodes
+        Return Root.SelectNodes(appkey, nsmgr)
 
     End Function
 
