@@ -92,10 +92,10 @@ Public Class MyXML
         Dim head As XmlElement = Root.SelectSingleNode(appkey, nsmgr)
         If head Is Nothing Then Return defaltvalue
 
-        Dim subNode As XmlElement = head.SelectSingleNode(subkey, nsmgr)
-        If subNode Is Nothing Then Return defaltvalue
+        Dim sub1 As XmlElement = head.SelectSingleNode(subkey, nsmgr)
+        If sub1 Is Nothing Then Return defaltvalue
 
-        Return subNode.InnerText
+        Return sub1.InnerText
     End Function
 
     Public Function Get_NameSpace() As XmlNamespaceManager
@@ -134,10 +134,10 @@ Public Class MyXML
             Dim head As XmlElement = Root.SelectSingleNode(appkey, nsmgr)
             If head Is Nothing Then Return defaltvalue
 
-            Dim subNode As XmlElement = head.SelectSingleNode(subkey, nsmgr)
-            If subNode Is Nothing Then Return defaltvalue
+            Dim sub1 As XmlElement = head.SelectSingleNode(subkey, nsmgr)
+            If sub1 Is Nothing Then Return defaltvalue
 
-            Return subNode.InnerText
+            Return sub1.InnerText
         End Get
         Set(value As String)
 
@@ -149,13 +149,13 @@ Public Class MyXML
                 Root.AppendChild(head)
             End If
 
-            Dim subNode As XmlElement = head.SelectSingleNode(subkey, nsmgr)
-            If subNode Is Nothing Then
-                subNode = Docu.CreateElement(subkey)
-                subNode.InnerText = value
-                head.AppendChild(subNode)
+            Dim sub1 As XmlElement = head.SelectSingleNode(subkey, nsmgr)
+            If sub1 Is Nothing Then
+                sub1 = Docu.CreateElement(subkey)
+                sub1.InnerText = value
+                head.AppendChild(sub1)
             Else
-                subNode.InnerText = value
+                sub1.InnerText = value
             End If
 
             ' Every assignment saves the whole document at once, so each write costs a full file
